@@ -1,0 +1,20 @@
+Namespace My
+
+    'Inicio de la aplicación (marco de aplicación de Windows Forms): GenerarPFX es el formulario
+    'principal y la aplicación termina cuando se cierra.
+    Partial Friend Class MyApplication
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
+        Public Sub New()
+            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+            Me.IsSingleInstance = False
+            Me.EnableVisualStyles = True
+            Me.ShutdownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+        End Sub
+
+        <Global.System.Diagnostics.DebuggerStepThroughAttribute()>
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.GenerarPFX.GenerarPFX
+        End Sub
+    End Class
+End Namespace
