@@ -130,7 +130,7 @@ Public Class GenerarPFX
             If InStr(elemento, "CN=") Or InStr(elemento, "CN =") Then
                 arreglo2 = elemento.Split("=")
                 texto = arreglo2(1)
-                texto = texto.Trim(" ")
+                texto = texto.Trim()
             End If
         Next
 
@@ -194,10 +194,11 @@ Public Class GenerarPFX
     ''' Quotes one argument so the Windows command-line parser gives it back unchanged. Backslashes
     ''' count as literal unless they come before a quote, so runs before a quote are doubled plus
     ''' one and a trailing run is doubled before the closing quote. For example, C:\my dir\ becomes
-    ''' "C:\my dir\\". An empty argument becomes "".
+    ''' "C:\my dir\\". An empty argument, or one that holds a backslash, is quoted too: Mono splits
+    ''' Arguments with shell rules, where an unquoted backslash escapes the next character.
     ''' </summary>
     Private Function CitarArgumento(ByVal argumento As String) As String
-        If argumento <> "" AndAlso argumento.IndexOfAny({" "c, ControlChars.Tab, ControlChars.Lf, ControlChars.Cr, """"c}) < 0 Then
+        If argumento <> "" AndAlso argumento.IndexOfAny({" "c, ControlChars.Tab, ControlChars.Lf, ControlChars.Cr, """"c, "\"c}) < 0 Then
             Return argumento
         End If
         Dim sb As New System.Text.StringBuilder("""")
