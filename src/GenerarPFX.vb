@@ -116,9 +116,9 @@ Public Class GenerarPFX
     End Sub
 
     ''' <summary>
-    ''' Returns the text after the first "=" of the last comma-separated piece that contains "CN="
-    ''' or "CN =". For example, "issuer=C = CR, CN = Foo" gives "Foo". It returns "" when no piece
-    ''' has a CN.
+    ''' Returns the text after the last "=" of the last comma-separated piece that contains "CN="
+    ''' or "CN =". For example, "issuer=C = CR, CN = Foo" and "issuer=CN = Foo" give "Foo". It
+    ''' returns "" when no piece has a CN.
     ''' </summary>
     Public Function obtenerCN(ByVal cadenatemporal As String) As String
         Dim arreglo As String() = {""}
@@ -129,7 +129,7 @@ Public Class GenerarPFX
         For Each elemento As String In arreglo
             If InStr(elemento, "CN=") Or InStr(elemento, "CN =") Then
                 arreglo2 = elemento.Split("=")
-                texto = arreglo2(1)
+                texto = arreglo2(arreglo2.Length - 1)
                 texto = texto.Trim()
             End If
         Next
@@ -165,11 +165,12 @@ Public Class GenerarPFX
 
     ''' <summary>
     ''' Appends the whole of fileCert to the temporary PEM. clase is used only in the error message.
-    ''' A relative name such as Raiz.crt resolves against the current directory.
+    ''' A relative name such as Raiz.crt resolves against rutaactual, the directory current at load,
+    ''' as the file dialogs may change the current directory.
     ''' </summary>
     Public Function generaChain(ByVal fileCert As String, ByVal clase As String) As Boolean
         Try
-            Using leerArchivo As New System.IO.StreamReader(fileCert)
+            Using leerArchivo As New System.IO.StreamReader(Path.Combine(rutaactual, fileCert))
                 certificado = leerArchivo.ReadToEnd
                 MsgBox("Leyendo el certificado " & fileCert)
             End Using
@@ -236,7 +237,9 @@ Public Class GenerarPFX
 
         Dim resultadoChain As Boolean
         ' Order in the temporary PEM is root, then intermediates, then the issued certificate
-        ' last. Each step appends, and the first failure stops before the PFX is built.
+        ' last. Each step appends, and the first failure stops before the PFX is built. It is
+        ' emptied first, as a try that stopped midway leaves what it appended.
+        File.WriteAllText(fic, "")
         resultadoChain = generaChain("Raiz.crt", "Clase Raiz")
         If resultadoChain = False Then
             Exit Sub
@@ -337,6 +340,7 @@ Public Class GenerarPFX
 
         MsgBox(cadenaComando)
 
+        Dim codigoSalida As Integer
         Try
             Dim salidap12 As String
             Dim inicioOpenSSL As New ProcessStartInfo() With {
@@ -357,6 +361,7 @@ Public Class GenerarPFX
                 proceso.Start()
                 salidap12 = proceso.StandardOutput.ReadToEnd()
                 proceso.WaitForExit()
+                codigoSalida = proceso.ExitCode
             End Using
 
             Threading.Thread.Sleep(3000)
@@ -369,8 +374,9 @@ Public Class GenerarPFX
             Environment.SetEnvironmentVariable("CLAVE_PFX", Nothing)
         End Try
 
-        ' Success is judged only by whether the output file exists.
-        If File.Exists(rutaDestinoCertificadoFinal) Then
+        ' Success needs openssl to end with 0 and the output file to exist: a PFX made earlier in
+        ' the same minute has the same name.
+        If codigoSalida = 0 AndAlso File.Exists(rutaDestinoCertificadoFinal) Then
 
             MsgBox("El certificado se creó y se movió a la carpeta seleccionada.", vbInformation + vbOKOnly, "¡Certificado creado exitosamente!")
         Else

@@ -2,8 +2,8 @@ Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Reading the PEM and "Generar PFX". Each test has a folder of its own, where stubs/ca publishes the
-''' chain and issues the user's key and PEM; the program runs in it, as it reads the chain from its
-''' current directory, and exports into its folder Destino.
+''' chain and issues the user's key and PEM; the program starts in it, as it reads the chain from the
+''' directory current at its start, and exports into its folder Destino.
 ''' </summary>
 Public Class ExportarTests
     Implements IDisposable
@@ -47,6 +47,11 @@ Public Class ExportarTests
     Private Function Exportar(llave As String, pem As String, clave As String) As List(Of String)
         Return Programa.Ejecutar(
             Sub(f)
+                ' Windows' file dialog leaves the current directory in the folder the user browsed to.
+                ' C:\tmp is the same from every folder there; under Mono it is the relative C:/tmp, so
+                ' that is made in the folder too.
+                Environment.CurrentDirectory = destino
+                Directory.CreateDirectory(Path.Combine("C:", "tmp"))
                 Control(f, "txtRutaKey").Text = llave
                 Control(f, "txtRutaPEM").Text = pem
                 Control(f, "txtGuardarEn").Text = destino
@@ -98,6 +103,20 @@ Public Class ExportarTests
         Dim sujetos = Regex.Matches(contenido, "subject=.*CN = (.*)").Cast(Of Match).Select(Function(m) m.Groups(1).Value)
         Assert.Equal(esperados, sujetos.OrderBy(Function(c) c))
         Assert.ThrowsAny(Of InvalidOperationException)(Function() Correr("openssl", "pkcs12", "-in", pfx, "-nodes", "-passin", "pass:otra"))
+    End Sub
+
+    <Fact>
+    Sub LlaveDeOtroCertificadoNoSeDaPorExportadaAunqueElPfxYaExista()
+        Dim usuario = Emitir("ClaseIIv3")
+        Dim otra = Path.Combine(carpeta, "otra")
+        Correr("ca", "emitir", carpeta, "ClaseIIv3", "Ana Mora", otra)
+        ' A PFX exported a moment ago, in this minute or the next, has the name this export gets.
+        For Each minuto In {DateTime.Now, DateTime.Now.AddMinutes(1)}
+            File.WriteAllText(Path.Combine(destino, "Certificado" & minuto.ToString("yyyyMMddHHmm") & ".pfx"), "")
+        Next
+        Dim ventanas = Exportar(otra & ".key", usuario & ".pem", "clave")
+        Assert.Contains(ventanas, Function(v) v.StartsWith("Error al crear certificado: "))
+        Assert.DoesNotContain(ventanas, Function(v) v.StartsWith("¡Certificado creado exitosamente!: "))
     End Sub
 
     <Fact>
