@@ -74,6 +74,8 @@ Public Class CrearCSR
 
         If abrirArchivo.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtRutaPEM.Text = abrirArchivo.FileName
+        Else
+            Exit Sub
         End If
 
         txtClavePEM.Enabled = False
@@ -86,7 +88,7 @@ Public Class CrearCSR
         "openssl x509 -noout -in """ + txtRutaPEM.Text + """ -subject > """ + archivotemp + """"
 
         Try
-            Shell("cmd.exe /c " + comando, AppWinStyle.MinimizedFocus)
+            Shell("cmd.exe /c " + comando, AppWinStyle.MinimizedFocus, True)
             'Espera 3 segundos y momento para asegurar que el archivo temporal fue correctamente creado.
             System.Threading.Thread.Sleep(3000)
         Catch ex As Exception
@@ -119,14 +121,14 @@ Public Class CrearCSR
                 olines = linea.Split(New Char() {","c})
 
             Else
-                olines(0) = ""
+                olines(0) = linea
             End If
         End If
 
         For Each ol In olines
             If InStr(ol, "CN=") Or InStr(ol, "CN =") Then
                 Dim name() As String = ol.Split(New Char() {"="c})
-                Dim dnombre As String = name(1)
+                Dim dnombre As String = name(name.Length - 1)
                 FriendlyName = dnombre.Trim()
             End If
         Next
@@ -153,10 +155,11 @@ Public Class CrearCSR
         Dim rutaCarpetaPfx As String
         Dim archivoPem As String
 
-        'Lee el certificado de servidor intermedio que se encuentra en el mismo directorio actual...
+        'Lee el certificado de servidor intermedio que se encuentra en el directorio actual al cargar,
+        'ya que el diálogo de archivos puede cambiarlo...
         Try
             ' Then Read it from the file.
-            Using sr As New System.IO.StreamReader("cert.crt")
+            Using sr As New System.IO.StreamReader(System.IO.Path.Combine(rutaactual, "cert.crt"))
                 archivoCrt = sr.ReadToEnd()
             End Using
 
@@ -228,7 +231,7 @@ Public Class CrearCSR
                     MsgBox(comando)
 
                     Try
-                        Shell("cmd.exe /c " + comando, AppWinStyle.MinimizedFocus)
+                        Shell("cmd.exe /c " + comando, AppWinStyle.MinimizedFocus, True)
                         'Espera 3 segundos y momento para asegurar que el archivo temporal fue correctamente creado.
                         System.Threading.Thread.Sleep(3000)
                     Catch ex As Exception
