@@ -19,7 +19,7 @@ Public Class GenerarPFX
         Me.Close()
     End Sub
 
-    Private Sub CrearCSR_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub GenerarPFX_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         txtGuardarEn.Text = RutaDesktop
         If (Not System.IO.Directory.Exists("C:\tmp")) Then
             Try
