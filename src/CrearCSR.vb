@@ -128,8 +128,7 @@ Public Class CrearCSR
         For Each ol In olines
             If InStr(ol, "CN=") Or InStr(ol, "CN =") Then
                 Dim name() As String = ol.Split(New Char() {"="c})
-                Dim dnombre As String = name(name.Length - 1)
-                FriendlyName = dnombre.Trim()
+                FriendlyName = name(name.Length - 1).Trim()
             End If
         Next
 
@@ -150,7 +149,6 @@ Public Class CrearCSR
 
         Dim comando As String
         Dim PEMPFX As String
-        Dim rutapfx As String
         Dim archivoCrt As String
         Dim rutaCarpetaPfx As String
         Dim archivoPem As String
@@ -216,8 +214,6 @@ Public Class CrearCSR
                         System.IO.File.Delete(rutaCarpetaPfx)
                     End If
 
-                    rutapfx = txtGuardarEn.Text + "\" + PEMPFX
-
                     'La clave se pasa a OpenSSL por variable de entorno
                     Environment.SetEnvironmentVariable("PFX_CLAVE", txtClavePEM.Text)
 
@@ -242,7 +238,7 @@ Public Class CrearCSR
                     Environment.SetEnvironmentVariable("PFX_CLAVE", Nothing)
 
                     ' resultado del comando CSR, hacer una validación corta para determinar si se generó exitosamente
-                    If System.IO.File.Exists(rutapfx) Then
+                    If System.IO.File.Exists(rutaCarpetaPfx) Then
                         MsgBox("El certificado se creó y se movió a la carpeta seleccionada.", MsgBoxStyle.Information, "¡Certificado creado exitosamente!")
                     Else
                         MsgBox("Hubo problemas en la creación del certificado. Por favor contacte al Administrador.", MsgBoxStyle.Exclamation, "Error al crear certificado")

@@ -7,8 +7,6 @@ Public Class GenerarPFX
     Dim certificado As String
     Dim issuer As String
     Dim cadenaComando As String
-    Dim cadenatemporal As String
-    Dim cadenaFechaHora As String
     Dim RutaDesktop As String = My.Computer.FileSystem.SpecialDirectories.Desktop & "\Solicitudes Certificados Renlalor\"
     Private Sub VerificarCamposVacios()
 
@@ -95,16 +93,10 @@ Public Class GenerarPFX
     End Sub
 
     Public Function pedirDN(ByVal dnObtener As String) As String
-        Dim salida As String
-
         ' dnObtener is passed straight to openssl x509 as an option, so it must be "subject" or
         ' "issuer".
         cadenaComando = "set OPENSSL_CONF=""" & rutaactual & "\openssl.cnf"" && openssl x509 -noout -in """ & txtRutaPEM.Text & """ -" & dnObtener
-        cadenatemporal = EjecutarComando(cadenaComando)
-
-        salida = obtenerCN(cadenatemporal)
-
-        Return salida
+        Return obtenerCN(EjecutarComando(cadenaComando))
     End Function
 
     Private Sub btnGuardarEn_Click(sender As Object, e As EventArgs) Handles btnGuardarEn.Click
@@ -121,7 +113,7 @@ Public Class GenerarPFX
     ''' returns "" when no piece has a CN.
     ''' </summary>
     Public Function obtenerCN(ByVal cadenatemporal As String) As String
-        Dim arreglo As String() = {""}
+        Dim arreglo As String()
         Dim arreglo2 As String()
         Dim texto As String = ""
         arreglo = cadenatemporal.Split(",")
@@ -223,9 +215,7 @@ Public Class GenerarPFX
     End Function
 
     Private Function cadenaFecha() As String
-        Dim d As DateTime = DateTime.Now
-        cadenaFechaHora = d.ToString("yyyyMMddHHmm")
-        Return cadenaFechaHora
+        Return DateTime.Now.ToString("yyyyMMddHHmm")
     End Function
 
     Private Sub btnGeneraP12_Click_1(sender As Object, e As EventArgs) Handles btnGeneraP12.Click
@@ -315,7 +305,6 @@ Public Class GenerarPFX
         If resultadoChain = False Then Exit Sub
 
 
-        Dim rutaDestinoCertificadoFinal As String
         Dim rutaCertificadoFinal As String
 
         MsgBox("pasó por aqui")
@@ -325,7 +314,6 @@ Public Class GenerarPFX
         Dim fileCertFinal As String = "Certificado" & cadenaFecha() & ".pfx"
 
         rutaCertificadoFinal = txtGuardarEn.Text & "\" & fileCertFinal
-        rutaDestinoCertificadoFinal = txtGuardarEn.Text & "\" & fileCertFinal
 
         'La clave se pasa por variable de entorno para que no aparezca en la línea de comandos
         Environment.SetEnvironmentVariable("CLAVE_PFX", txtClavePEM.Text)
@@ -342,7 +330,6 @@ Public Class GenerarPFX
 
         Dim codigoSalida As Integer
         Try
-            Dim salidap12 As String
             Dim inicioOpenSSL As New ProcessStartInfo() With {
                 .FileName = "openssl",
                 .Arguments = lineaArgumentos,
@@ -359,7 +346,7 @@ Public Class GenerarPFX
             Using proceso As New Process()
                 proceso.StartInfo = inicioOpenSSL
                 proceso.Start()
-                salidap12 = proceso.StandardOutput.ReadToEnd()
+                proceso.StandardOutput.ReadToEnd()
                 proceso.WaitForExit()
                 codigoSalida = proceso.ExitCode
             End Using
@@ -376,7 +363,7 @@ Public Class GenerarPFX
 
         ' Success needs openssl to end with 0 and the output file to exist: a PFX made earlier in
         ' the same minute has the same name.
-        If codigoSalida = 0 AndAlso File.Exists(rutaDestinoCertificadoFinal) Then
+        If codigoSalida = 0 AndAlso File.Exists(rutaCertificadoFinal) Then
 
             MsgBox("El certificado se creó y se movió a la carpeta seleccionada.", vbInformation + vbOKOnly, "¡Certificado creado exitosamente!")
         Else
